@@ -17,12 +17,12 @@ Public Class clsProfile
 				Selector(SubElement)
 			Next
 			SetCountriesOfOrigin()
+			' Dividers collected from both the cast and crew sections are published before
+			' SetNumberOf, which counts them.
+			Me.Dividers = m_LstDividers.ToArray
 			' Runs after SetCountriesOfOrigin because NumberOfCoOs counts the array it builds.
 			SetNumberOf()
 			ScanImages(CStr(DvdElement.Element("ID")))
-			' Dividers collected from both the cast and crew sections are published only here,
-			' after SetNumberOf has run.
-			Me.Dividers = m_LstDividers.ToArray
 			' Runs after every element has been read, so MediaTypes already includes any custom
 			' media type.
 			CheckBoxSet()
@@ -139,31 +139,35 @@ Public Class clsProfile
 
 				' Decoding pixel dimensions opens each file, so it is done only when requested;
 				' only the first frame is measured.
-				If Me.MeasureImageSizes Then
-					If IO.File.Exists(FrontImageFile) Then
-						Using File As IO.FileStream = IO.File.OpenRead(FrontImageFile)
-							Dim decoder As System.Windows.Media.Imaging.BitmapDecoder = System.Windows.Media.Imaging.BitmapDecoder.Create(File,
-						   System.Windows.Media.Imaging.BitmapCreateOptions.IgnoreColorProfile,
-						   System.Windows.Media.Imaging.BitmapCacheOption.Default)
-							Me.FrontImageHeight = decoder.Frames(0).PixelHeight
-							Me.FrontImageWidth = decoder.Frames(0).PixelWidth
-						End Using
-					End If
-					If IO.File.Exists(BackImageFile) Then
-						Using File As IO.FileStream = IO.File.OpenRead(BackImageFile)
-							Dim decoder As System.Windows.Media.Imaging.BitmapDecoder = System.Windows.Media.Imaging.BitmapDecoder.Create(File,
-						   System.Windows.Media.Imaging.BitmapCreateOptions.IgnoreColorProfile,
-						   System.Windows.Media.Imaging.BitmapCacheOption.Default)
-							Me.BackImageHeight = decoder.Frames(0).PixelHeight
-							Me.BackImageWidth = decoder.Frames(0).PixelWidth
-						End Using
-					End If
-				End If
+				' The decoding lives in its own method, so runtimes without PresentationCore load it
+				' only when sizes are measured.
+				If Me.MeasureImageSizes Then MeasureImages(FrontImageFile, BackImageFile)
 
 			End If
 		Catch ex As Exception
 			clsError.ShowError(ex)
 		End Try
+	End Sub
+
+	Private Sub MeasureImages(ByVal FrontImageFile As String, ByVal BackImageFile As String)
+		If IO.File.Exists(FrontImageFile) Then
+			Using File As IO.FileStream = IO.File.OpenRead(FrontImageFile)
+				Dim decoder As System.Windows.Media.Imaging.BitmapDecoder = System.Windows.Media.Imaging.BitmapDecoder.Create(File,
+			   System.Windows.Media.Imaging.BitmapCreateOptions.IgnoreColorProfile,
+			   System.Windows.Media.Imaging.BitmapCacheOption.Default)
+				Me.FrontImageHeight = decoder.Frames(0).PixelHeight
+				Me.FrontImageWidth = decoder.Frames(0).PixelWidth
+			End Using
+		End If
+		If IO.File.Exists(BackImageFile) Then
+			Using File As IO.FileStream = IO.File.OpenRead(BackImageFile)
+				Dim decoder As System.Windows.Media.Imaging.BitmapDecoder = System.Windows.Media.Imaging.BitmapDecoder.Create(File,
+			   System.Windows.Media.Imaging.BitmapCreateOptions.IgnoreColorProfile,
+			   System.Windows.Media.Imaging.BitmapCacheOption.Default)
+				Me.BackImageHeight = decoder.Frames(0).PixelHeight
+				Me.BackImageWidth = decoder.Frames(0).PixelWidth
+			End Using
+		End If
 	End Sub
 
 	Private Sub Selector(ByVal SubElement As XElement)

@@ -8,8 +8,8 @@ Public Class clsUpdate
 
     Private Shared m_dict As Dictionary(Of String, String)
 
-    'Set these values manually
-    Private Const VersionFile As String = "http://updates.example/Versions.txt"
+    'Set these values manually; the VersionFile setting points elsewhere
+    Friend Const VersionFile As String = "http://updates.example/Versions.txt"
 
     ''' <summary>
     ''' Returns the listed version only when it is newer than CurrentVersion; in every other case,
@@ -77,7 +77,7 @@ Public Class clsUpdate
             Dim myStream As Stream
             Try
                 myClient.Headers.Add("User-Agent: Other")
-                myStream = myClient.OpenRead(VersionFile)
+                myStream = myClient.OpenRead(clsSettings.VersionFile)
             Catch ex As Exception
                 Return False
             End Try
