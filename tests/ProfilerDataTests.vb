@@ -23,3 +23,22 @@ Public Class ProfilerDataTests
     End Sub
 
 End Class
+
+Public Class ProfilerDataErrorTests
+
+    <Test>
+    Public Sub MissingFileIsReportedAndLoadStillCompletes()
+        Dim Errors As New StringWriter
+        Dim OldError = Console.Error
+        Console.SetError(Errors)
+        Try
+            Dim Completed As RunWorkerCompletedEventArgs = Nothing
+            Dim Data = LoadCollection(DataFile("missing.xml"), Completed)
+            Assert.That(Data.ProfilerDictionary, [Is].Empty)
+        Finally
+            Console.SetError(OldError)
+        End Try
+        Assert.That(Errors.ToString, Does.Contain("missing.xml"))
+    End Sub
+
+End Class
