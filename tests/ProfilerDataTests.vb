@@ -20,6 +20,10 @@ Public Class ProfilerDataTests
         Assert.That(Parent.NumberOfUncredited, [Is].EqualTo(1))
         Assert.That(Parent.NumberOfVoiceOnly, [Is].EqualTo(1))
         Assert.That(Parent.Director, [Is].EqualTo({"Cora Dunn"}))
+        ' The same collection written without indentation or line breaks loads every profile.
+        Dim Unindented = Path.Combine(Path.GetTempPath, Path.GetRandomFileName)
+        File.WriteAllText(Unindented, Xml.Linq.XDocument.Load(DataFile("collection.xml")).ToString(Xml.Linq.SaveOptions.DisableFormatting))
+        Assert.That(LoadCollection(Unindented, Completed).ProfilerDictionary.Keys, [Is].EquivalentTo({"1001.4", "1002.4"}))
     End Sub
 
 End Class

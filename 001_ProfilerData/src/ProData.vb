@@ -92,6 +92,7 @@ Public Class ProData
 				If LineIn.Trim.StartsWith("<DVD>") Then NumberOfProfiles += 1
 				LineIn = sr.ReadLine
 			Loop
+			sr.Close()
 			' This halves the count of lines starting with "<DVD>". Dividing an Integer rounds to
 			' even, for example 5 becomes 2.5, then 2.
 			NumberOfProfiles /= 2
@@ -129,10 +130,11 @@ Public Class ProData
 				Dim Index As Integer = 0
 				Dim UsersDict As New SortedList(Of String, String)
 				reader.ReadStartElement("Collection")
-				reader.ReadToFollowing("DVD")
-				' XNode.ReadFrom leaves the reader after the element. When ReadToFollowing finds
-				' no further DVD, Name is no longer "DVD" and the loop ends.
-				Do While reader.Name Is "DVD" AndAlso m_bgwLoad.CancellationPending = False
+				If reader.Name <> "DVD" Then reader.ReadToFollowing("DVD")
+				' XNode.ReadFrom leaves the reader after the element, which is already the next DVD
+				' in a file without indentation. When ReadToFollowing finds no further DVD, Name is
+				' no longer "DVD" and the loop ends.
+				Do While reader.Name = "DVD" AndAlso m_bgwLoad.CancellationPending = False
 					Index += 1
 					Dim D As XElement = XNode.ReadFrom(reader)
 					Dim P As New clsProfile
@@ -158,7 +160,7 @@ Public Class ProData
 						m_bgwLoad.ReportProgress((Index * 100) \ m_NumProfiles)
 					End If
 
-					reader.ReadToFollowing("DVD")
+					If reader.Name <> "DVD" Then reader.ReadToFollowing("DVD")
 				Loop
 				' After a cancel, Users keeps the list from the previous load, and no box sets are
 				' repaired.
