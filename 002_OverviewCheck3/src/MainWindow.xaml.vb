@@ -131,7 +131,7 @@ Public Class MainWindow
             ' StreamWriter creates if it is missing.
             IgnoreWord(strWord)
 
-            Dim strLanguage = clsLocalities.GetLang(m_Profile.ID_LocalityDesc)
+            Dim strLanguage = FallbackCheck(clsLocalities.GetLang(m_Profile.ID_LocalityDesc))
             Dim strFile = $"{ My.Application.Info.DirectoryPath}\AddedWords-{strLanguage}.txt"
             Using sw As New StreamWriter(strFile, True)
                 sw.WriteLine(strWord)
@@ -192,7 +192,9 @@ Public Class MainWindow
                 m_ClickedRun.TextDecorations = Nothing
             End If
 
-            SpellCheck(CType(rtbOverview.Document.Blocks(0), Paragraph))
+            For Each para As Paragraph In rtbOverview.Document.Blocks
+                SpellCheck(para)
+            Next
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
@@ -472,7 +474,8 @@ Public Class MainWindow
             m_Dict = m_objData.ProfilerDictionary
             mnuShowProcessing.Header = $"{m_Dict.Count} profiles loaded."
             pBarLoad.Value = 100
-            ' Only Next is enabled; the first profile is shown when it is pressed.
+            ' Only Next is enabled; the first profile of the new list is shown when it is pressed.
+            m_Index = -1
             btnNext.IsEnabled = True
             InitializeDatatable()
             SetSelectedLinks()
@@ -567,6 +570,8 @@ Public Class MainWindow
             If winSet.ShowDialog = True Then
                 SetSelectedLinks()
                 m_Index = -1
+                btnNext.IsEnabled = m_SelectedLinks IsNot Nothing
+                btnPrev.IsEnabled = False
             End If
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -668,6 +673,8 @@ Public Class MainWindow
         If e.Key = Key.System AndAlso e.SystemKey = Key.S AndAlso m_Profile IsNot Nothing Then ' Alt is a system button, S is the select button
             m_SelectPending = True
         End If
+        ' Keys typed in the notes stay there.
+        If e.OriginalSource Is txtNotes Then Return
         Select Case e.Key
             Case Key.Left
                 If btnPrev.IsEnabled Then
@@ -769,9 +776,9 @@ Public Class MainWindow
     ''' </summary>
     Private Sub SaveVerifiedList()
         Try
-            ' An empty list leaves an existing file untouched. Lines are written in ID order,
-            ' because SortedList keeps its values sorted by key.
-            If m_VerifiedList.Count > 0 Then
+            ' An empty list empties an existing file. Lines are written in ID order, because
+            ' SortedList keeps its values sorted by key.
+            If m_VerifiedList.Count > 0 OrElse File.Exists(VerifiedFileName) Then
                 If File.Exists(VerifiedFileName) Then
                     File.Delete(VerifiedFileName)
                 End If
@@ -963,7 +970,7 @@ Public Class MainWindow
                 End If
             Next
             rtbOverview.Document = fd
-            btnDoubleSpace.IsEnabled = m_DoubleSpace
+            btnDoubleSpace.IsEnabled = m_DoubleSpace AndAlso clsSettings.JolieAvailable
             rtbOverview.Background = m_Background
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -995,9 +1002,9 @@ Public Class MainWindow
             btnEdit.IsEnabled = True
             chkVerified.IsEnabled = True
             If clsSettings.AutoVerify Then
-                ' Setting IsChecked in code does not raise Click, so auto-verify only ticks the
-                ' box. An ID enters m_VerifiedList only through a user click.
+                ' Setting IsChecked in code does not raise Click, so the ID is added here.
                 chkVerified.IsChecked = True
+                If Not IsInVerifiedList(m_Profile.ID) Then m_VerifiedList.Add(m_Profile.ID, m_Profile.ID)
             Else
                 chkVerified.IsChecked = IsInVerifiedList(m_Profile.ID)
             End If
@@ -1061,6 +1068,7 @@ Public Class MainWindow
                 Dim FirstSpace As Boolean = False
 
                 For Each inline As Run In para.Inlines
+                    inline.Tag = Nothing
                     ' Every Run built by BuildParagraph has at least one character, which this
                     ' Substring relies on. Punctuation is its own Run, so a "." Run marks the next
                     ' word as a sentence start, and the spaces after it keep the flag because
@@ -1296,7 +1304,7 @@ Public Class MainWindow
             If xdoc IsNot Nothing Then
                 Dim xel = xdoc.Element("DVD").Element("Overview").ToString
                 ' Replaces all double spaces
-                xel = xel.Replace("  ", " ")
+                xel = RegularExpressions.Regex.Replace(xel, " {2,}", " ")
                 Dim xe = XElement.Parse(xel)
                 Dim strr() = xe.Value.Split(Environment.NewLine.ToCharArray)
                 ' The helper service reads this file during setdata. It is deleted in

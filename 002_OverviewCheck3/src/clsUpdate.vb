@@ -93,6 +93,8 @@ Public Class clsUpdate
                     success = True
                 End If
             End While
+            sr.Close()
+            myClient.Dispose()
 
         Catch ex As Exception
             clsError.ShowError(ex)

@@ -28,7 +28,7 @@ Public Class winEditLanguages
             Dim aLang As String() = File.ReadAllLines(cLangFile)
             For Each line As String In aLang
                 ' Lines without ";" are skipped; any field after the second is dropped, e.g.
-                ' "en_US;English" gives Locality "en_US", Language "English".
+                ' "United States;en_US;English" gives Locality "United States", Language "en_US".
                 If line.Contains(";") Then
                     Dim values As String() = line.Split(";")
                     Dim row As DataRow = m_DataTable.NewRow()

@@ -53,7 +53,7 @@ Public Class winError
             Dim email As String = "support@mailhost.example"
             Dim subject As String = String.Format("Error in {0}", txtProgram.Text)
             ' "%0D%0A" is the URL-encoded line break a mailto body needs.
-            Dim body As String = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbCrLf, "%0D%0A"))
+            Dim body As String = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, Uri.EscapeDataString(txtError.Text).Replace("%0A", "%0D%0A"))
             Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", email, subject, body))
         Catch ex As Exception
             MessageBox.Show("Unable to create email")

@@ -33,7 +33,7 @@ Public Class winSettings
             clsSettings.ShowAll = chkShowAll.IsChecked
             clsSettings.AutoVerify = chkAutoVerify.IsChecked
             clsSettings.GreenLining = chkGreenline.IsChecked
-            clsSettings.FontSize = CDbl(CType(cboFontSize.SelectedItem, ComboBoxItem).Content)
+            If cboFontSize.SelectedItem IsNot Nothing Then clsSettings.FontSize = CDbl(CType(cboFontSize.SelectedItem, ComboBoxItem).Content)
             ' Setting DialogResult closes the dialog; the two validation catches leave it open so
             ' the entry can be corrected.
             DialogResult = True
