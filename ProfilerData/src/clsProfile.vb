@@ -272,7 +272,7 @@ Public Class clsProfile
 					SRP.SetAmount(SubElement)
 					Me.SRP = SRP
 				Case "Actors"
-					Dim BtnLstActors As New Dictionary(Of String, clsActor)
+					Dim DictActors As New Dictionary(Of String, clsActor)
 					Dim LstCast As New List(Of clsActor)
 					For Each Performer As XElement In SubElement.Elements
 						Dim Actor As New clsActor
@@ -280,8 +280,8 @@ Public Class clsProfile
 						If Actor.DividerType = clsActor.eDividerType.Performer Then
 							' Actors holds each performer name once, first occurrence kept, while
 							' Cast keeps every entry and divider in document order.
-							If Not BtnLstActors.ContainsKey(Actor.FullName) Then
-								BtnLstActors.Add(Actor.FullName, Actor)
+							If Not DictActors.ContainsKey(Actor.FullName) Then
+								DictActors.Add(Actor.FullName, Actor)
 							End If
 							LstCast.Add(Actor)
 						ElseIf Actor.DividerType = clsActor.eDividerType.EndDivider Then
@@ -298,12 +298,12 @@ Public Class clsProfile
 							m_Episode = Performer.FirstAttribute.Value
 						End If
 					Next
-					Me.Actors = BtnLstActors.Values.ToArray
+					Me.Actors = DictActors.Values.ToArray
 					Me.Cast = LstCast.ToArray
 					' Cleared so the Credits section does not inherit the last cast episode.
 					m_Episode = String.Empty
 				Case "Credits"
-					Dim BtnLstCredits As New Dictionary(Of String, clsCredit)
+					Dim DictCredits As New Dictionary(Of String, clsCredit)
 					Dim LstDirector As New List(Of String)
 					Dim LstCrew As New List(Of clsCredit)
 					For Each CrewMember As XElement In SubElement.Elements
@@ -314,8 +314,8 @@ Public Class clsProfile
 							' and writer keeps two entries; a repeat of the same pair keeps the
 							' first.
 							Dim CreditKey As String = String.Format("{0}/{1}", Credit.FullName, Credit.CreditSubtype)
-							If Not BtnLstCredits.ContainsKey(CreditKey) Then
-								BtnLstCredits.Add(CreditKey, Credit)
+							If Not DictCredits.ContainsKey(CreditKey) Then
+								DictCredits.Add(CreditKey, Credit)
 							End If
 							LstCrew.Add(Credit)
 						ElseIf Credit.DividerType = clsCredit.eDividerType.EndDivider Then
@@ -335,7 +335,7 @@ Public Class clsProfile
 							m_Episode = CrewMember.FirstAttribute.Value
 						End If
 					Next
-					Me.Credits = BtnLstCredits.Values.ToArray
+					Me.Credits = DictCredits.Values.ToArray
 					Me.Crew = LstCrew.ToArray
 					m_Episode = String.Empty
 					Me.Director = LstDirector.ToArray
@@ -390,9 +390,9 @@ Public Class clsProfile
 					Dim LstEvents As New List(Of clsEvent)
 					Dim LstWatchedBy As New List(Of clsWatchedBy)
 					For Each ev As XElement In SubElement.Elements
-						Dim Ev2 As New clsEvent
-						Ev2.SetEvent(ev)
-						LstEvents.Add(Ev2)
+						Dim ProfileEvent As New clsEvent
+						ProfileEvent.SetEvent(ev)
+						LstEvents.Add(ProfileEvent)
 						' CStr of a missing EventType gives Nothing, so such an event is kept in
 						' Events but never in WatchedBy.
 						Dim EventType As String = CStr(ev.Element("EventType"))
@@ -428,13 +428,13 @@ Public Class clsProfile
 					Me.Tags = Tagslist.ToArray
 
 				Case "Locks"
-					Dim l As New clsLocks
-					l.SetLocks(SubElement)
-					Me.Locks = l
+					Dim Locks As New clsLocks
+					Locks.SetLocks(SubElement)
+					Me.Locks = Locks
 				Case "Exclusions"
-					Dim Ol As New clsExclusions
-					Ol.SetExclusions(SubElement)
-					Me.Exclusions = Ol
+					Dim Exclusions As New clsExclusions
+					Exclusions.SetExclusions(SubElement)
+					Me.Exclusions = Exclusions
 				Case "MyLinks", "PluginCustomData"
 					' Do Nothing
 				Case "CustomMediaType"
@@ -444,10 +444,9 @@ Public Class clsProfile
 					MTl.Add(SubElement.Value)
 					Me.MediaTypes = MTl.ToArray
 				Case Else
-					Dim Sname As String = SubElement.Name.LocalName
 					' Unknown element names are reported instead of ignored, so schema additions
 					' show up; the only names skipped on purpose are listed above.
-					Throw New FormatException(String.Format("Node {0} was not expected!", Sname))
+					Throw New FormatException(String.Format("Node {0} was not expected!", SubElement.Name.LocalName))
 			End Select
 		Catch ex As Exception
 			clsError.ShowError(ex)
