@@ -150,8 +150,7 @@ Public Class MainWindow
     Private Sub cmnuIgnore_Click(sender As Object, e As RoutedEventArgs) _
         Handles cmnuIgnore.Click
         Try
-            Dim strTempWord As String = m_ClickedRun.Text
-            IgnoreWord(strTempWord)
+            IgnoreWord(m_ClickedRun.Text)
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
@@ -167,11 +166,10 @@ Public Class MainWindow
         Handles cmnuSuggestions.Click
         Try
             Dim winSug As New winSuggestions
-            Dim strTempWord As String = m_ClickedRun.Text
             ' An "Error" Run exists only when this locality has a dictionary, so this lookup
             ' succeeds whenever the menu item is visible.
             Dim spell As Hunspell = m_SpellDicts(m_Profile.ID_LocalityDesc)
-            winSug.suggestions = spell.Suggest(strTempWord)
+            winSug.suggestions = spell.Suggest(m_ClickedRun.Text)
             winSug.ShowDialog()
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -961,8 +959,7 @@ Public Class MainWindow
             ' Only the literal <b>, </b>, <i> and </i> tags are removed. CR is dropped so that
             ' lines split on LF alone; empty lines give no paragraph, so an empty overview leaves
             ' an empty document.
-            Text = Text.Replace("<b>", "").Replace("</b>", "").Replace("<i>", "").Replace("</i>", "").Replace(vbCr,
-                                                                                                              "")
+            Text = Text.Replace("<b>", "").Replace("</b>", "").Replace("<i>", "").Replace("</i>", "").Replace(vbCr, "")
             For Each strLine In Text.Split(vbLf)
                 If Not String.IsNullOrEmpty(strLine) Then
                     Dim p = BuildParagraph(strLine)
