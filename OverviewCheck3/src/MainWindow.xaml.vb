@@ -43,7 +43,7 @@ Public Class MainWindow
     Private m_Background As Brush = Brushes.White ' Background color = white, gives the possibility to change it.
 #End Region
 
-#Region "Locus Thread"
+#Region "Profile and word handling"
     ''' <summary>
     '''  Click to edit
     ''' </summary>
@@ -1053,8 +1053,8 @@ Public Class MainWindow
     Private Function SpellCheck(para As Paragraph) As Boolean
         Dim flgSpellcheck As Boolean = True ' true if the paragraph pass the spell check or don't contain a bad sentence
         Dim strSentenceSeperator = ".!?" ' a word that contain this characters will be treated as the start of a new sentence
-        Dim WordsWeide As New SortedList(Of String, Integer)
-        Dim CollectionOfLanguagesForGreenLighting() As Integer = {0, 1, 2, 3, 4, 44}
+        Dim WordCounts As New SortedList(Of String, Integer)
+        Dim LocalityIDsForTrailingS() As Integer = {0, 1, 2, 3, 4, 44}
         Try
             ' Without a dictionary for this locality nothing is marked and the background turns
             ' light yellow. CheckDictionary adds a dictionary only when the language is in
@@ -1097,7 +1097,7 @@ Public Class MainWindow
                         FirstSpace = False
                         inline.TextDecorations = Nothing
                         FirstSentence = False ' ho ho, it is not the start of a new sentence
-                    ElseIf strInline.EndsWith("s") AndAlso CollectionOfLanguagesForGreenLighting.Contains(CInt(m_Profile.ID_LocalityID)) Then ' Single word sp  may not handle 
+                    ElseIf strInline.EndsWith("s") AndAlso LocalityIDsForTrailingS.Contains(CInt(m_Profile.ID_LocalityID)) Then ' Single word sp  may not handle 
                         Dim strwithout_s As String = strInline.Substring(0, strInline.Length - 1)
                         If spell.Spell(strwithout_s) Then
                             FirstSpace = False
@@ -1127,10 +1127,10 @@ Public Class MainWindow
                     If strInline.Length > 1 Then
                         ' Counts every cleansed word longer than one character, correct ones
                         ' included, keyed in lower case.
-                        If Not WordsWeide.ContainsKey(strInline.ToLower) Then
-                            WordsWeide.Add(strInline.ToLower, 1)
+                        If Not WordCounts.ContainsKey(strInline.ToLower) Then
+                            WordCounts.Add(strInline.ToLower, 1)
                         Else
-                            WordsWeide(strInline.ToLower) += 1
+                            WordCounts(strInline.ToLower) += 1
                         End If
                     End If
                 Next
@@ -1145,7 +1145,7 @@ Public Class MainWindow
                             ' turns amber and overrides its red or green mark; cleansed words are
                             ' compared case-insensitively. Counts are per paragraph, so a word
                             ' found once in each of two paragraphs keeps its red or green mark.
-                            If inline.Tag = "Error" AndAlso WordsWeide.ContainsKey(Word) AndAlso WordsWeide(Word) > 1 Then
+                            If inline.Tag = "Error" AndAlso WordCounts.ContainsKey(Word) AndAlso WordCounts(Word) > 1 Then
                                 inline.TextDecorations = m_tdCollAmber
                                 inline.Foreground = System.Windows.Media.Brushes.DarkSlateGray
                             End If
@@ -1219,12 +1219,12 @@ Public Class MainWindow
     ''' <summary>
     '''  Reads the current data from the server
     ''' </summary>
-    ''' <param name="UPC">The ID to read</param>
+    ''' <param name="ID">The ID to read</param>
     ''' <returns>The xml data read</returns>
-    Private Function ReadLocalProfile(UPC As String) As XDocument
+    Private Function ReadLocalProfile(ID As String) As XDocument
         Dim xdocResult As XDocument = Nothing
         Try
-            Dim tcpRes = clsJolie.GetResult($"?cmd=""xml""&pid=""{UPC}""&raw=""true""&sync=""now""")
+            Dim tcpRes = clsJolie.GetResult($"?cmd=""xml""&pid=""{ID}""&raw=""true""&sync=""now""")
             ' The status is compared as the string "200". Any other status becomes an exception
             ' that is shown, and Nothing is returned, which callers check for.
             If tcpRes.HTTPResult = "200" Then
@@ -1299,16 +1299,16 @@ Public Class MainWindow
             ' meanwhile, so m_Profile stays the profile being fixed.
             Dim xdoc = ReadLocalProfile(m_Profile.ID)
             If xdoc IsNot Nothing Then
-                Dim xel = xdoc.Element("DVD").Element("Overview").ToString
+                Dim strOverview = xdoc.Element("DVD").Element("Overview").ToString
                 ' Replaces all double spaces
-                xel = RegularExpressions.Regex.Replace(xel, " {2,}", " ")
-                Dim xe = XElement.Parse(xel)
-                Dim strr() = xe.Value.Split(Environment.NewLine.ToCharArray)
+                strOverview = RegularExpressions.Regex.Replace(strOverview, " {2,}", " ")
+                Dim xe = XElement.Parse(strOverview)
+                Dim straLines() = xe.Value.Split(Environment.NewLine.ToCharArray)
                 ' The helper service reads this file during setdata. It is deleted in
                 ' RunWorkerCompleted after the reload, so it has to stay until then. WriteAllLines
                 ' writes UTF-8, matching the encoding used when the file is read back.
                 m_TempFile = $"{Path.GetTempPath}{Path.GetRandomFileName}"
-                File.WriteAllLines(m_TempFile, strr)
+                File.WriteAllLines(m_TempFile, straLines)
                 tcpResult = clsJolie.GetResult($"?cmd=""setdata""&pid=""{m_Profile.ID}""&field=""overview""&file=""{m_TempFile}""")
             End If
         Catch ex As Exception
