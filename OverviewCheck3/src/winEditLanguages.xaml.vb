@@ -53,8 +53,7 @@ Public Class winEditLanguages
             For Each row As DataRow In m_DataTable.Rows
                 ' The whole file is rewritten from the grid, so skipped lines and extra fields are
                 ' lost.
-                Dim v As String = String.Format("{0};{1}", row(0), row(1))
-                saveList.Add(v)
+                saveList.Add(String.Format("{0};{1}", row(0), row(1)))
             Next
 
             IO.File.WriteAllLines(cLangFile, saveList.ToArray)

@@ -23,7 +23,6 @@ Public Class winError
 
         ' The revision number is left out.
         txtVersion.Text = String.Format("{0}.{1}.{2}", aInfo.Version.Major, aInfo.Version.Minor, aInfo.Version.Build)
-        aInfo = Nothing
 
         txtTime.Text = Now.ToShortDateString & " " & Now.ToLongTimeString
 
