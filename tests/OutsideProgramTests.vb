@@ -30,7 +30,7 @@ Public Class OutsideProgramTests
         Using Jolie = StartProgram(Path.Combine(AppDir, "Jolie.exe"), $"{clsSettings.PortNum} ""{Collection}""")
             Try
                 Dim Ver As Version = New Version()
-                For Try_ = 1 To 50
+                For Attempt = 1 To 50
                     Ver = clsJolie.Ping()
                     If Ver.Major > 0 Then Exit For
                     Threading.Thread.Sleep(100)
@@ -74,7 +74,7 @@ Public Class OutsideProgramTests
         Dim Profile As New ProfilerData.clsProfile With {.ID = "1001.4"}
         clsProfiler.EditProfile(Profile.ID)
         Assert.That(clsProfiler.txtMessage, Does.Contain("edit 1001.4"))
-        For Try_ = 1 To 100
+        For Attempt = 1 To 100
             If Not clsEditWindow.IsOpen(Profile) Then Exit For
             Threading.Thread.Sleep(100)
         Next
